@@ -28,7 +28,7 @@ Public Class HistoryForm
         If cmbFile.SelectedIndex < 0 Then Exit Sub  'this is essential
         ' Only names of .txt files in dataPath are listed, so the full path is rebuilt here; files
         ' are read as UTF-16.
-        Dim sr As New StreamReader(dataPath & "\" & cmbFile.SelectedItem, Encoding.Unicode)
+        Dim sr As New StreamReader(dataPath & "\" & CStr(cmbFile.SelectedItem), Encoding.Unicode)
         Dim content As String
         content = sr.ReadToEnd
         txtHistory.Text = content

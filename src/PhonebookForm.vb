@@ -21,6 +21,21 @@ Public Class PhonebookForm
     ''' </summary>
     Private currentDevice As Integer
 
+    Private Sub SwitchDevice(ByVal device As Integer)
+        currentDevice = device
+        If device = 0 Then
+            pb.AddEntry = AddressOf pbSIM.AddEntry
+            pb.DelEntry = AddressOf pbSIM.DelEntry
+            pb.GetEntry = AddressOf pbSIM.GetEntry
+            pb.GetAllEntry = AddressOf pbSIM.GetAllEntry
+        Else
+            pb.AddEntry = AddressOf pbPDA.AddEntry
+            pb.DelEntry = AddressOf pbPDA.DelEntry
+            pb.GetEntry = AddressOf pbPDA.GetEntry
+            pb.GetAllEntry = AddressOf pbPDA.GetAllEntry
+        End If
+    End Sub
+
     Private Sub mnuPhone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPhone.Click
         ' If the phone cannot be initialised, the menu checks and the current device stay as
         ' they were.

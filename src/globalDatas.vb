@@ -68,7 +68,7 @@ Public Module globalDatas
 
     Public Function GetApplicationStartupDirectory() As String
         Dim exePath As String = _
-            System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+            System.Reflection.Assembly.GetExecutingAssembly().Location
         Dim exeStartupDirectory As String = _
             System.IO.Path.GetDirectoryName(exePath)
         Return exeStartupDirectory
@@ -76,8 +76,9 @@ Public Module globalDatas
 
     Public Sub WriteHistory(ByVal status As PhoneController.AT_SMSStatus, _
                             ByVal number As String, ByVal time As Date, ByVal content As String)
-        ' The file name follows the device's short date format, so each day gets a new file.
-        Dim path As String = dataPath + "\" + Now.Date.ToShortDateString + ".txt"
+        ' The file name follows the device's short date format, with "-" for "/", so each day gets
+        ' a new file.
+        Dim path As String = dataPath + "\" + Now.Date.ToShortDateString.Replace("/", "-") + ".txt"
 
         ' Append mode adds to the day's file. The text is written as UTF-16.
         Dim writer As New StreamWriter(path, True, System.Text.Encoding.Unicode)
