@@ -184,10 +184,11 @@ Public Class LineTerminal
                 End If
             Loop
 
-            MyPhone.ReleaseMutex()
-
             Return mInputBuffer.ToString
         Finally
+            ' Released on a timeout or a closed port too, or the monitor thread's next command
+            ' would wait for it forever.
+            MyPhone.ReleaseMutex()
             bClose = True
         End Try
 
