@@ -21,6 +21,7 @@ Public Class LineTerminal
 
     ' Field
     Private mInputBuffer As New System.Text.StringBuilder
+    Private mBufferLock As New Object
     ''' <summary>
     ''' Each array lists alternatives and any one match counts; the default empty entry never
     ''' matches, because the checks need an index above 0.
@@ -184,7 +185,7 @@ Public Class LineTerminal
                 End If
             Loop
 
-            Return mInputBuffer.ToString
+            Return BufferText()
         Finally
             ' Released on a timeout or a closed port too, or the monitor thread's next command
             ' would wait for it forever.
@@ -194,14 +195,20 @@ Public Class LineTerminal
 
     End Function
 
+    Private Function BufferText() As String
+        SyncLock mBufferLock
+            Return mInputBuffer.ToString
+        End SyncLock
+    End Function
+
     Private Sub ThreadReceive()
         Dim CmpBuffer As String = String.Empty
 
         Do While Not bClose
             System.Threading.Thread.Sleep(1)
             ' Searches run only when the buffer text has changed.
-            If Not (CmpBuffer = mInputBuffer.ToString) Then
-                CmpBuffer = mInputBuffer.ToString
+            If Not (CmpBuffer = BufferText()) Then
+                CmpBuffer = BufferText()
                 For Each OneRxTerminal As String In mRxTermStr
                     ' A match at index 0, the very start of the reply, is not counted.
                     If CmpBuffer.IndexOf(OneRxTerminal) > 0 Then
@@ -223,8 +230,8 @@ Public Class LineTerminal
         Do While Not bMonitorClose
             ' A string still in the buffer is reported again on every later change to the buffer.
             System.Threading.Thread.Sleep(500)
-            If Not (CmpBuffer = mInputBuffer.ToString) Then
-                CmpBuffer = mInputBuffer.ToString
+            If Not (CmpBuffer = BufferText()) Then
+                CmpBuffer = BufferText()
                 For Each OneStrToNotify As String In mStrToNotify
                     If CmpBuffer.IndexOf(OneStrToNotify) > 0 Then
                         ' Raised on the monitor thread, so handlers that touch controls must
@@ -260,8 +267,11 @@ Public Class LineTerminal
             ' Encoding.ASCII turns bytes above 127 into "?".
             Dim strPortData As String = System.Text.Encoding.ASCII. _
                             GetString(byData, 0, byData.Length)
-            ' Appended on the port's receive path while the watcher threads read the same buffer.
-            mInputBuffer.Append(strPortData)
+            ' Appended on the port's receive path while the watcher threads read the same buffer,
+            ' so both take its lock.
+            SyncLock mBufferLock
+                mInputBuffer.Append(strPortData)
+            End SyncLock
         End If
 
     End Sub

@@ -579,14 +579,14 @@ Public Class PhoneController
         Dim resultArray() As String = result.Split(CChar(Chr(10)))(1).Substring(6).Split(","c)
         Dim rawValue As Integer = CInt(resultArray(0))
         ' Maps the raw reading to a negative level; 99 and unmapped values give 0. Example: 15
-        ' gives -109 + 15 * 2 = -79.
+        ' gives -113 + 15 * 2 = -83.
         Select Case rawValue
             Case 0
                 Return -113
             Case 1
                 Return -111
             Case 2 To 30
-                Return -109 + rawValue * 2
+                Return -113 + rawValue * 2
             Case 31
                 Return -51
             Case 99

@@ -126,6 +126,7 @@ Partial Class PhonebookForm
         '
         'lstPB
         '
+        Me.lstPB.CheckBoxes = True
         Me.lstPB.Columns.Add(Me.ColumnHeader1)
         Me.lstPB.Columns.Add(Me.ColumnHeader2)
         Me.lstPB.Columns.Add(Me.ColumnHeader3)

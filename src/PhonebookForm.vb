@@ -233,6 +233,11 @@ Public Class PhonebookForm
         If currentDevice = 1 Then mnuRefresh_Click(Nothing, Nothing)
     End Sub
 
+    Private Sub cmnuMsgHistory_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnuMsgHistory.Click
+        Dim hf As New HistoryForm
+        hf.ShowDialog()
+    End Sub
+
     Private Sub mnuSendMsg_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSendMsg.Click
         ' Sends to the focused row, not the checked ones; column 2 holds the number.
         If lstPB.FocusedItem Is Nothing Then Exit Sub

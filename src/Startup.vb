@@ -31,7 +31,7 @@ Public Class globalDatas
             ' the first entry, because IndexOf of an empty string is 0.
             If PhonebookEntry(i).Phone.IndexOf(number) >= 0 Or _
             number.IndexOf(PhonebookEntry(i).Phone) >= 0 Then _
-            Return String.Empty
+            Return PhonebookEntry(i).Name
         Next
         Return number
     End Function
@@ -40,7 +40,7 @@ Public Class globalDatas
         If PhonebookEntry Is Nothing Then Return name
         For i As Integer = 0 To globalData.PhonebookEntry.Length - 1
             If globalData.PhonebookEntry(i).Name.IndexOf(name) >= 0 Then _
-                Return String.Empty
+                Return globalData.PhonebookEntry(i).Phone
         Next
         Return name
     End Function
@@ -74,6 +74,17 @@ Public Sub main()
     lt.StopMonitor()
     Phonebook.SaveData(pbDataPath, globalData.PhonebookEntry)
     SaveSetting()
+End Sub
+
+''' <summary>
+''' Raised on LineTerminal's monitor thread for a received message or a status report: it goes to
+''' the history, and the main window shows it on the UI thread.
+''' </summary>
+Private Sub pc_NewIncomingMsg(ByVal ID As Integer, ByVal number As String, ByVal time As Date, ByVal IsStatusReport As Boolean, ByVal Content As String) Handles pc.NewIncomingMsg
+    Global.PocketSMS.globalDatas.WriteHistory(PhoneController.AT_SMSStatus.REC_READ, number, time, Content)
+    SendSMSForm.ReplyNumber = number
+    SendSMSForm.ReplyContent = Content
+    SendSMSForm.Invoke(New EventHandler(AddressOf SendSMSForm.RefreshReplyInfo))
 End Sub
 
 Public Function LoadSetting() As Boolean

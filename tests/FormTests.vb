@@ -31,6 +31,18 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub HistoryWindowShowsTheDayFile()
+        Global.PocketSMS.globalDatas.WriteHistory(PhoneController.AT_SMSStatus.STO_SENT, "13900000041", Now, "history text")
+        Dim form As New HistoryForm
+        form.Show()
+        Dim day As String = Path.GetFileName(PhoneSession.DayFile)
+        Assert.Contains(day, form.cmbFile.Items.Cast(Of String))
+        form.cmbFile.SelectedItem = day
+        Assert.Contains("history text", form.txtHistory.Text)
+        form.Close()
+    End Sub
+
+    <Fact>
     Public Sub GroupPickTicksEnteredNumbersAndWritesTicked()
         globalData.PhonebookEntry = New Phonebook.Entry(1) {}
         globalData.PhonebookEntry(0).Phone = "13900000001"

@@ -39,6 +39,10 @@ Public Class PhoneSession
         End SyncLock
     End Function
 
+    Public Shared Function DayFile() As String
+        Return Path.Combine(dataPath, Now.Date.ToShortDateString.Replace("/", "-") & ".txt")
+    End Function
+
     Public Sub Type(ByVal line As String)
         phone.StandardInput.WriteLine(line)
     End Sub

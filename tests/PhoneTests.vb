@@ -10,7 +10,7 @@ Public Class PhoneTests
             form.cmbBaudRate.Text = "115200"
             form.btnConnect.PerformClick()
             Assert.Equal("端口已打开|初始化手机....|取得基本信息:|厂商:FakePhone|型号:FP-1|IMSI:460001234567890|" & _
-                "短信中心:+8613800100500|信号:-69|本机号码:13800000000|电量:80|", form.txtStatus.Text.Replace(vbCrLf, "|"))
+                "短信中心:+8613800100500|信号:-73|本机号码:13800000000|电量:80|", form.txtStatus.Text.Replace(vbCrLf, "|"))
             form.Close()
         End Using
     End Sub
@@ -38,11 +38,65 @@ Public Class PhoneTests
             Assert.Equal(2, phone.Printed("sent "))
             Dim stored() As PhoneController.OneSMS = pc.GetSMS(PhoneController.AT_SMSStatus.STO_SENT)
             Assert.Equal(New String() {"13900000011", "13900000012"}, stored.Select(Function(sms) sms.DestinationNumber))
-            Dim history As String = File.ReadAllText(Path.Combine(dataPath, Now.Date.ToShortDateString.Replace("/", "-") & ".txt"))
+            Dim history As String = File.ReadAllText(PhoneSession.DayFile)
             Assert.Contains("-> 13900000011  ", history)
             Assert.Contains("-> 13900000012  ", history)
             form.Close()
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedMessageReachesHistoryAndMainWindow()
+        Using phone As New PhoneSession()
+            globalData.PhonebookEntry = New Phonebook.Entry(0) {}
+            globalData.PhonebookEntry(0).Name = "张三"
+            globalData.PhonebookEntry(0).Phone = "13912345678"
+            phone.Type("deliver 0891683108100005F0040D91683119325476F8000862216110345123044F60597D")
+            PhoneSession.WaitFor(Function() Startup.SendSMSForm.txtSource.Text = "你好")
+            Assert.Equal("+8613912345678", Startup.SendSMSForm.txtNumber.Text)
+            Assert.Contains("<- 张三  " & New Date(2026, 12, 16, 1, 43, 15).ToLongTimeString & Environment.NewLine & "你好", _
+                File.ReadAllText(PhoneSession.DayFile))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StatusReportShowsOutcomeAndLeavesThePhone()
+        Using phone As New PhoneSession()
+            phone.Type("report 0006050B813119325476F8622161103451236221611035512300")
+            PhoneSession.WaitFor(Function() Startup.SendSMSForm.txtSource.Text = "发送成功")
+            Assert.Equal("13912345678", Startup.SendSMSForm.txtNumber.Text)
+            Assert.Empty(pc.GetSMS(PhoneController.AT_SMSStatus.ALL))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MapsSignalReadingsToDBm()
+        ' A line of the test's own, answering AT+CSQ with each reading in turn.
+        File.Delete("COM9")
+        File.Delete("COM9.phone")
+        Dim socat As Process = Process.Start("socat", "pty,raw,echo=0,link=COM9 pty,raw,echo=0,link=COM9.phone")
+        PhoneSession.WaitFor(Function() File.Exists("COM9") And File.Exists("COM9.phone"))
+        Dim commands As New FileStream("COM9.phone", FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 1)
+        Dim replies As New FileStream("COM9.phone", FileMode.Open, FileAccess.Write, FileShare.ReadWrite, 1)
+        lt.Port = "COM9"
+        lt.Open()
+        pc.LineTerm = lt
+        lt.RxTerminalChar = New String() {"OK"}
+        For Each reading() As Integer In New Integer()() {New Integer() {0, -113}, New Integer() {2, -109}, _
+                New Integer() {30, -53}, New Integer() {31, -51}, New Integer() {99, 0}}
+            Dim answer As Threading.Tasks.Task = Threading.Tasks.Task.Run( _
+                Sub()
+                    While commands.ReadByte() <> 13
+                    End While
+                    Dim reply() As Byte = Text.Encoding.ASCII.GetBytes(vbCrLf & "+CSQ: " & reading(0) & ",99" & vbCrLf & vbCrLf & "OK" & vbCrLf)
+                    replies.Write(reply, 0, reply.Length)
+                    replies.Flush()
+                End Sub)
+            Assert.Equal(reading(1), pc.GetQualityOfService())
+            answer.Wait()
+        Next
+        lt.Close()
+        socat.Kill()
     End Sub
 
     <Fact>

@@ -7,6 +7,10 @@ Public Class StartupFixture
 
     Public Sub New()
         Directory.CreateDirectory(Startup.dataPath)
+        ' The main window runs on a UI thread of its own, as Startup.main runs it.
+        Dim ui As New Threading.Thread(Sub() Application.Run(Startup.SendSMSForm))
+        ui.IsBackground = True
+        ui.Start()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
