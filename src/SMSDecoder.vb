@@ -124,11 +124,7 @@ Namespace SMS.Decoder
         ''' Swaps the digits of each octet and drops the F filler: "3119F2" gives "13912".
         ''' </summary>
         Private Shared Function Swapped(ByVal PDU As String, ByVal index As Integer, ByVal octets As Integer) As String
-            Dim sb As New StringBuilder
-            For i As Integer = index To index + octets - 1
-                sb.Append(PDU.Chars(i * 2 + 1)).Append(PDU.Chars(i * 2))
-            Next
-            Return sb.ToString.TrimEnd("F"c)
+            Return Encoder.SMS.SemiOctets(PDU.Substring(index * 2, octets * 2)).TrimEnd("F"c)
         End Function
 
         ''' <summary>

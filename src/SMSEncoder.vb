@@ -78,7 +78,7 @@ Namespace SMS.Encoder
         ''' <summary>
         ''' Digits in swapped pairs, padded with F: "13912" gives "3119F2".
         ''' </summary>
-        Private Shared Function SemiOctets(ByVal number As String) As String
+        Friend Shared Function SemiOctets(ByVal number As String) As String
             Dim digits As String = number.TrimStart("+"c)
             If digits.Length Mod 2 = 1 Then digits &= "F"
             Dim sb As New StringBuilder
