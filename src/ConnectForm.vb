@@ -18,10 +18,10 @@ Public Class ConnectForm
 
 
     ''' <summary>
-    ''' Holds the port, speed and phone details gathered by a test; it replaces Startup.globalData
-    ''' only when the form is confirmed.
+    ''' Starts as a copy of the settings and holds the port, speed and phone details gathered by a
+    ''' test; it replaces Startup.globalData only when the form is confirmed.
     ''' </summary>
-    Dim phoneInfo As New Startup.globalDatas
+    Dim phoneInfo As Startup.globalDatas = Startup.globalData.Clone()
 
     Private Sub frmConnect_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         For i As Integer = 1 To 9
@@ -102,7 +102,7 @@ Public Class ConnectForm
 
         Startup.lt.Close()
 
-        ' Fields the test did not reach keep whatever phoneInfo held when this form was created.
+        ' Fields the test did not reach keep the settings held when this form was created.
         Startup.globalData = phoneInfo
         Startup.SaveSetting()
         ' Reloading straight after saving makes globalData match what was stored.

@@ -125,16 +125,22 @@ Public Class LineTerminal
     ''' returns everything received once a terminator appears; either timeout throws.
     ''' </summary>
     Public Function SendCmd(ByVal Cmd As String, ByVal CmdAfterWait As String) As String
-        ' Each call starts its own receive thread, and the Finally sets bClose to end it.
+        ' The line is taken before the receive thread starts, so a call from another thread cannot
+        ' end this call's receive thread or start its own in its place.
+        MyPhone.WaitOne()
+        ' Each call starts its own receive thread, which ends when the Finally sets bClose or when
+        ' the next call's thread takes its place.
         bClose = False
         thReceive = New System.Threading.Thread(AddressOf ThreadReceive)
         thReceive.Priority = System.Threading.ThreadPriority.AboveNormal
         thReceive.Start()
         Try
-            MyPhone.WaitOne()
             Cmd &= vbCrLf
             ' A fresh buffer means the returned text holds only replies to this command.
             mInputBuffer = New System.Text.StringBuilder
+            ' Both flags are cleared before sending, so a reply that comes at once still counts.
+            eventStrAppear = False
+            eventRxDone = False
 
             Dim sData As Char() = Cmd.ToCharArray
             Dim bData(sData.Length - 1) As Byte
@@ -146,7 +152,6 @@ Public Class LineTerminal
             Next
             Output = bData
 
-            eventStrAppear = False
             Dim T0 As DateTime = Now
 
             ' The two-stage send happens only when CmdAfterWait is given.
@@ -173,7 +178,6 @@ Public Class LineTerminal
 
             ' The timer restarts here, so a two-stage send can wait up to twice TimeOut.
             T0 = Now
-            eventRxDone = False
 
             Do While True
                 System.Threading.Thread.Sleep(10)
@@ -187,10 +191,10 @@ Public Class LineTerminal
 
             Return BufferText()
         Finally
+            bClose = True
             ' Released on a timeout or a closed port too, or the monitor thread's next command
             ' would wait for it forever.
             MyPhone.ReleaseMutex()
-            bClose = True
         End Try
 
     End Function
@@ -204,7 +208,7 @@ Public Class LineTerminal
     Private Sub ThreadReceive()
         Dim CmpBuffer As String = String.Empty
 
-        Do While Not bClose
+        Do While Not bClose And thReceive Is System.Threading.Thread.CurrentThread
             System.Threading.Thread.Sleep(1)
             ' Searches run only when the buffer text has changed.
             If Not (CmpBuffer = BufferText()) Then

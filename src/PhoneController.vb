@@ -439,7 +439,7 @@ Public Class PhoneController
                 Return oneSMS.Length
             End With
         Catch ex As Exception
-            Debugger.Break()
+            If Debugger.IsAttached Then Debugger.Break()
             Return 0
         End Try
     End Function
@@ -478,7 +478,7 @@ Public Class PhoneController
             rnt.Index = CInt(oneRetArray(0))
             rnt.Number = oneRetArray(1).Replace("""", "")
             rnt.Type = CInt(oneRetArray(2))
-            rnt.Name = oneRetArray(3).Replace("""", "")
+            rnt.Name = oneRetArray(3).Replace("""", "").Replace(vbCr, "")
             Return rnt
         Catch ex As Exception
             Dim rnt As PhonebookEntry

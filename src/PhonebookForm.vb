@@ -70,7 +70,8 @@ Public Class PhonebookForm
     End Sub
 
     Private Sub mnuRefresh_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRefresh.Click
-        If currentDevice = 0 Then globalDatas.InitPhone()
+        ' As in mnuPhone_Click, a phone that cannot be initialised leaves the list as it was.
+        If currentDevice = 0 AndAlso globalDatas.InitPhone() = False Then Exit Sub
 
         Dim entries() As Phonebook.Entry
         entries = pb.GetAllEntry.Invoke
@@ -244,5 +245,6 @@ Public Class PhonebookForm
         Dim sendFrm As New SendSMSForm()
         sendFrm.txtNumber.Text = lstPB.FocusedItem.SubItems(2).Text
         sendFrm.ShowDialog()
+        sendFrm.Dispose()
     End Sub
 End Class

@@ -44,6 +44,13 @@ Public Class globalDatas
         Next
         Return name
     End Function
+
+    ''' <summary>
+    ''' A copy of the settings; the copy shares the phonebook array and RecentSent.
+    ''' </summary>
+    Public Function Clone() As globalDatas
+        Return CType(MemberwiseClone(), globalDatas)
+    End Function
 End Class
 Public globalData As New globalDatas
 Public phoneInited As Boolean
@@ -106,6 +113,8 @@ Public Function LoadSetting() As Boolean
         pc.ServiceCenterNumber = globalData.ServiceCenter
         Return True
     Catch ex As Exception
+        ' Closed here too, or the open file would stop SaveSetting from writing it.
+        If reader IsNot Nothing Then reader.Close()
         Return False
     End Try
 End Function

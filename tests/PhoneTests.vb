@@ -16,14 +16,32 @@ Public Class PhoneTests
     End Sub
 
     <Fact>
-    Public Sub ConnectionTestWithBadSpeedCannotOpenThePort()
+    Public Sub ConnectionTestWithBadSpeedCannotOpenThePortAndKeepsTheSettings()
+        globalData.Port = "COM3"
         Dim form As New ConnectForm
         form.Show()
         form.cmbPort.Text = "COM8"
         form.cmbBaudRate.Text = "fast"
         form.btnConnect.PerformClick()
         Assert.StartsWith("无法打开端口", form.txtStatus.Text)
-        form.Close()
+        form.btnClose.PerformClick()
+        Assert.Equal("COM3", globalData.Port)
+    End Sub
+
+    <Fact>
+    Public Sub CommandsFromTwoThreadsEachGetTheirReply()
+        Using phone As New PhoneSession()
+            Dim threads As Integer = Process.GetCurrentProcess().Threads.Count
+            Dim senders() As Threading.Tasks.Task(Of String()) = Enumerable.Range(0, 2).Select(Function(t) Threading.Tasks.Task.Run( _
+                Function() Enumerable.Range(0, 20).Select(Function(i) pc.GetIMSI()).ToArray())).ToArray()
+            ' Commands in quick succession leave one receive thread running at a time.
+            Dim most As Integer
+            While Not senders.All(Function(t) t.IsCompleted)
+                most = Math.Max(most, Process.GetCurrentProcess().Threads.Count)
+            End While
+            Assert.All(senders.SelectMany(Function(t) t.Result), Sub(imsi) Assert.Equal("460001234567890", imsi))
+            Assert.InRange(most, 0, threads + 6)
+        End Using
     End Sub
 
     <Fact>
@@ -132,6 +150,24 @@ Public Class PhoneTests
             Assert.Empty(form.lstPB.Items)
             form.Close()
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub PhonebookRefreshKeepsTheListWhenThePhoneCannotStart()
+        globalData.PhonebookEntry = New Phonebook.Entry(0) {}
+        globalData.PhonebookEntry(0).Name = "张三"
+        globalData.Port = "COM7"
+        lt.Close()
+        Dim form As New PhonebookForm
+        form.Show()
+        ' The error box is answered, and the Setup form that follows closed, as a user would.
+        Dim user As New Timer With {.Interval = 100, .Enabled = True}
+        AddHandler user.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList.ForEach(Sub(f) f.Close())
+        form.mnuRefresh.PerformClick()
+        user.Dispose()
+        Application.OpenForms.OfType(Of ConnectForm).ToList.ForEach(Sub(f) f.Close())
+        Assert.Equal("张三", form.lstPB.Items(0).SubItems(1).Text)
+        form.Close()
     End Sub
 
     <Fact>
