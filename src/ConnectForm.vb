@@ -23,7 +23,7 @@ Public Class ConnectForm
     ''' </summary>
     Dim phoneInfo As Startup.globalDatas = Startup.globalData.Clone()
 
-    Private Sub frmConnect_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ConnectForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         For i As Integer = 1 To 9
             cmbPort.Items.Add("COM" & i)
         Next

@@ -16,7 +16,7 @@ Public Class GroupForm
         'Add any initialization after the InitializeComponent() call
     End Sub
 
-    Private Sub frmGroup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub GroupForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Show()
         If globalData.PhonebookEntry Is Nothing Then Exit Sub
 

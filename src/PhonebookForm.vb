@@ -46,7 +46,7 @@ Public Class PhonebookForm
         mnuRefresh_Click(Nothing, Nothing)
     End Sub
 
-    Private Sub frmPhonebook_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub PhonebookForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Show()
         SwitchDevice(0)
         If globalData.PhonebookEntry IsNot Nothing Then RefreshData(globalData.PhonebookEntry)

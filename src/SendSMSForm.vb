@@ -16,7 +16,7 @@ Public Class SendSMSForm
         Me.txtMsg.SelectAll()
     End Sub
 
-    Private Sub SendSMS_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub SendSMSForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Show()
     End Sub
 
@@ -121,7 +121,7 @@ Public Class SendSMSForm
         Me.txtMsg.Text = ""
     End Sub
 
-    Private Sub mnuClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuExit.Click
+    Private Sub MenuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuExit.Click
         Me.Close()
     End Sub
 
@@ -134,7 +134,7 @@ Public Class SendSMSForm
         pf.ShowDialog()
     End Sub
 
-    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuSetup.Click
+    Private Sub MenuSetup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuSetup.Click
         Dim cf As New ConnectForm
         cf.Show()
     End Sub
