@@ -17,7 +17,7 @@ Public Class PhoneController
         Public Text As String
         Public Type As SMSBase.SMSType
 
-        Public EMSTotolPiece As Integer
+        Public EMSTotalPiece As Integer
         Public EMSCurrentPiece As Integer
 
         Public IsStatusReport As Boolean
@@ -97,8 +97,8 @@ Public Class PhoneController
     ''' <summary>
     ''' Returns the reference reported by the phone for each part sent, or {-1} if any part fails.
     ''' </summary>
-    Public Function SendSMS(ByVal DescNum As String, ByVal RequireStatusReport As Boolean, ByVal Text As String) As Integer()
-        Dim oneSMS() As String = ProduceSMS(DescNum, RequireStatusReport, Text)
+    Public Function SendSMS(ByVal DestNum As String, ByVal RequireStatusReport As Boolean, ByVal Text As String) As Integer()
+        Dim oneSMS() As String = ProduceSMS(DestNum, RequireStatusReport, Text)
 
         Dim Index As Integer
         Dim PDULen As Integer
@@ -285,7 +285,7 @@ Public Class PhoneController
         OneSMS.ReceivedDate = BaseInfo.ReceivedDate
         OneSMS.Type = BaseInfo.Type
 
-        OneSMS.EMSTotolPiece = BaseInfo.EMSTotolPiece
+        OneSMS.EMSTotalPiece = BaseInfo.EMSTotalPiece
         OneSMS.EMSCurrentPiece = BaseInfo.EMSCurrentPiece
         Return OneSMS
     End Function
@@ -417,9 +417,9 @@ Public Class PhoneController
     ''' Returns the number of parts stored, or 0 on the first failure or exception; parts written
     ''' before a failure stay in storage.
     ''' </summary>
-    Public Function WriteSMS(ByVal DescNum As String, ByVal RequireStatusReport As Boolean, ByVal Text As String, Optional ByVal Status As AT_SMSStatus = AT_SMSStatus.STO_SENT) As Integer
+    Public Function WriteSMS(ByVal DestNum As String, ByVal RequireStatusReport As Boolean, ByVal Text As String, Optional ByVal Status As AT_SMSStatus = AT_SMSStatus.STO_SENT) As Integer
         Try
-            Dim oneSMS() As String = ProduceSMS(DescNum, RequireStatusReport, Text)
+            Dim oneSMS() As String = ProduceSMS(DestNum, RequireStatusReport, Text)
 
             Dim PDULen As Integer
 
@@ -505,20 +505,20 @@ Public Class PhoneController
         Dim pbStatus As PhonebookStatus = GetCurrentPhoneBookStatus()
         ' Slots are scanned from 1 and empty ones skipped until Used entries are found; Used = 0
         ' gives an empty array.
-        Dim returnStucture(pbStatus.Used - 1) As PhonebookEntry
+        Dim returnStructure(pbStatus.Used - 1) As PhonebookEntry
 
         Dim index As Integer = 1
         Dim i As Integer = 1
         While i <= pbStatus.Used
             Dim result As PhonebookEntry = GetPhonebookEntry(index)
             If result.Index <> 0 Then
-                returnStucture(i - 1) = result
+                returnStructure(i - 1) = result
                 i = i + 1
             End If
             index = index + 1
         End While
 
-        Return returnStucture
+        Return returnStructure
     End Function
 
     Public Function AddPhonebookEntry(ByVal pbEntry As PhonebookEntry) As Boolean

@@ -145,7 +145,7 @@ Public Class Phonebook
 				Dim result As Entry
 				result = New Entry
 				con = cons.Item(ID)
-				Me.setupListViewItem(con, result.Name, result.Phone)
+				Me.GetNameAndPhone(con, result.Name, result.Phone)
 				result.ID = ID
 				ol.Logoff()
 				Return result
@@ -169,7 +169,7 @@ Public Class Phonebook
 					' ID holds the 1-based item position, the same numbering the other PDA methods
 					' take.
 					con = cons.Item(i + 1)
-					Me.setupListViewItem(con, entries(i).Name, entries(i).Phone)
+					Me.GetNameAndPhone(con, entries(i).Name, entries(i).Phone)
 					entries(i).ID = i + 1
 				Next
 				ol.Logoff()
@@ -183,7 +183,7 @@ Public Class Phonebook
 		''' Business number wins, then mobile, then home. If all are empty, phone is left as passed
 		''' in.
 		''' </summary>
-		Private Sub setupListViewItem(ByVal pa As PocketOutlook.Contact, ByRef nameColValue As String, ByRef phone As String)
+		Private Sub GetNameAndPhone(ByVal pa As PocketOutlook.Contact, ByRef nameColValue As String, ByRef phone As String)
 			nameColValue = pa.FileAs
 			If pa.BusinessTelephoneNumber.Length Then
 				phone = pa.BusinessTelephoneNumber

@@ -36,7 +36,7 @@ Namespace SMS.Decoder
             Public Type As SMSBase.SMSType
             Public StatusFromReport As SMS_STATUS_REPORT.EnumStatus
             Public ReceivedDate As Date
-            Public EMSTotolPiece As Integer
+            Public EMSTotalPiece As Integer
             Public EMSCurrentPiece As Integer
         End Class
 
@@ -91,7 +91,7 @@ Namespace SMS.Decoder
                     ' IEI 00 has an 8-bit reference, 08 a 16-bit one; total and sequence are the
                     ' element's last two octets.
                     If ud(i) = 0 Or ud(i) = 8 Then
-                        info.EMSTotolPiece = ud(i + ud(i + 1))
+                        info.EMSTotalPiece = ud(i + ud(i + 1))
                         info.EMSCurrentPiece = ud(i + ud(i + 1) + 1)
                     End If
                     i += 2 + ud(i + 1)

@@ -24,8 +24,8 @@ Public Class SendSMSForm
         If Me.InputPanel1.Enabled And (Not Me.txtMsg Is Nothing) Then
             ' While the panel is up the box only shrinks, to end 5 px above the panel. Otherwise
             ' it is restored to end 5 px above the checkbox row.
-            Dim iTmpHeigh As Integer = Me.InputPanel1.Bounds.Top - Me.txtMsg.Top - 5
-            If iTmpHeigh < Me.txtMsg.Height Then Me.txtMsg.Height = iTmpHeigh
+            Dim iTmpHeight As Integer = Me.InputPanel1.Bounds.Top - Me.txtMsg.Top - 5
+            If iTmpHeight < Me.txtMsg.Height Then Me.txtMsg.Height = iTmpHeight
         Else
             Me.txtMsg.Height = Me.chkStatusReport.Top - 5 - Me.txtMsg.Top
         End If
@@ -33,14 +33,14 @@ Public Class SendSMSForm
 
     Private Sub txtMsg_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMsg.TextChanged
         Dim iNum, i As Integer
-        Dim bIs96 As Integer
+        Dim bIsUCS2 As Integer
         Dim strContent As String
         strContent = Me.txtMsg.Text
         For i = 0 To strContent.Length - 1
             ' Asc is negative for a double-byte character. One such character switches the whole
             ' message to the 70/66 limits.
             If Asc(strContent.Chars(i)) < 0 Then
-                bIs96 = 1
+                bIsUCS2 = 1
                 Exit For
             End If
         Next
@@ -48,7 +48,7 @@ Public Class SendSMSForm
 
         Dim iSplit As Integer
         Me.Text = iNum
-        If bIs96 = 0 Then
+        If bIsUCS2 = 0 Then
             If iNum <= 160 Then
                 iSplit = 1
                 Me.Text += "/160"
@@ -60,7 +60,7 @@ Public Class SendSMSForm
             End If
         End If
 
-        If bIs96 = 1 Then
+        If bIsUCS2 = 1 Then
             If iNum <= 70 Then
                 iSplit = 1
                 Me.Text += "/70"

@@ -57,7 +57,7 @@ Public Class PDUTests
         Assert.Equal(String.Empty, info.Text)
 
         info = Decoder.PDUDecoder.Decode("00440B813119325476F80000622161103451230F050003CC0201A061391DF4769701")
-        Assert.Equal(2, info.EMSTotolPiece)
+        Assert.Equal(2, info.EMSTotalPiece)
         Assert.Equal(1, info.EMSCurrentPiece)
         Assert.Equal("Part one", info.Text)
 
