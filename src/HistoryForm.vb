@@ -29,9 +29,7 @@ Public Class HistoryForm
         ' Only names of .txt files in dataPath are listed, so the full path is rebuilt here; files
         ' are read as UTF-16.
         Dim sr As New StreamReader(dataPath & "\" & CStr(cmbFile.SelectedItem), Encoding.Unicode)
-        Dim content As String
-        content = sr.ReadToEnd
-        txtHistory.Text = content
+        txtHistory.Text = sr.ReadToEnd
         sr.Close()
     End Sub
 End Class

@@ -159,9 +159,7 @@ Public Class LineTerminal
                 Do While True
                     System.Threading.Thread.Sleep(1)
                     If eventStrAppear Then Exit Do
-                    Dim T1 As DateTime = Now
-                    Dim tsDiff As TimeSpan = T1.Subtract(T0)
-                    If tsDiff.TotalMilliseconds >= mTimeOut Then
+                    If Now.Subtract(T0).TotalMilliseconds >= mTimeOut Then
                         Throw New System.Exception("Wait for certain string timeout!")
                     End If
                 Loop
@@ -182,9 +180,7 @@ Public Class LineTerminal
             Do While True
                 System.Threading.Thread.Sleep(10)
                 If eventRxDone Then Exit Do
-                Dim T1 As DateTime = Now
-                Dim tsDiff As TimeSpan = T1.Subtract(T0)
-                If tsDiff.TotalMilliseconds >= mTimeOut Then
+                If Now.Subtract(T0).TotalMilliseconds >= mTimeOut Then
                     Throw New System.Exception("Wait for term char timeout!")
                 End If
             Loop
@@ -264,8 +260,7 @@ Public Class LineTerminal
 
 
     Private Sub LineTerminal_DataReceived() Handles MyBase.DataReceived
-        Dim byData(InBufferCount - 1) As Byte
-        byData = Input
+        Dim byData() As Byte = Input
 
         If byData.Length > 0 Then
             ' Encoding.ASCII turns bytes above 127 into "?".

@@ -158,7 +158,7 @@ Public Class PhoneController
 
     Public Function GetSMS(ByVal Status As AT_SMSStatus) As OneSMS()
         Dim result As String = mLineTerm.SendCmd("AT+CMGL=" & Status)
-        Dim resultArray() As String = result.Split(CChar(Chr(13)))
+        Dim resultArray() As String = result.Split(Chr(13))
         ' Split on CR leaves a leading empty piece, a header line and a PDU line per message, then
         ' closing lines. Example: one message gives 6 pieces, (6 - 4) / 2 - 1 = 0, so one slot.
         ' "OK" alone gives 3 pieces and -1, an empty array.
@@ -270,8 +270,7 @@ Public Class PhoneController
     End Function
 
     Private Function DecodeSMS(ByVal Index As Integer, ByVal PDUCode As String) As OneSMS
-        Dim BaseInfo As New PDUDecoder.BaseInfo
-        BaseInfo = PDUDecoder.Decode(PDUCode)
+        Dim BaseInfo As PDUDecoder.BaseInfo = PDUDecoder.Decode(PDUCode)
 
         Dim OneSMS As New OneSMS
         OneSMS.Index = Index
@@ -473,7 +472,7 @@ Public Class PhoneController
         Try
             ' The second LF-separated line holds "+CPBR: " (7 characters) then index, number, type
             ' and name.
-            Dim oneRetArray() As String = result.Split(CChar(Chr(10)))(1).Substring(7).Split(","c)
+            Dim oneRetArray() As String = result.Split(Chr(10))(1).Substring(7).Split(","c)
             Dim rnt As PhonebookEntry
             rnt.Index = CInt(oneRetArray(0))
             rnt.Number = oneRetArray(1).Replace("""", "")
@@ -494,7 +493,7 @@ Public Class PhoneController
         End If
 
         ' Field 0 is the storage name; used count and capacity follow.
-        Dim oneRetArray() As String = result.Split(CChar(Chr(10)))(1).Substring(7).Split(","c)
+        Dim oneRetArray() As String = result.Split(Chr(10))(1).Substring(7).Split(","c)
         Dim rnt As PhonebookStatus
         rnt.Used = CInt(oneRetArray(1))
         rnt.Capacity = CInt(oneRetArray(2))
@@ -537,46 +536,45 @@ Public Class PhoneController
 
     Public Function GetIMSI() As String
         Dim result As String = mLineTerm.SendCmd("AT+CIMI")
-        Dim result2() As String = result.Split(CChar(Chr(10)))
-        Return result2(1).Replace(vbCr, "")
+        Return result.Split(Chr(10))(1).Replace(vbCr, "")
     End Function
 
     Public Function GetOwnNumber() As String
         Dim result As String = mLineTerm.SendCmd("AT+CNUM")
         ' Skips "+CNUM: " (7 characters); field 1 is the number, field 0 the name.
-        Dim result2() As String = result.Split(CChar(Chr(10)))(1).Substring(7).Split(","c)
+        Dim result2() As String = result.Split(Chr(10))(1).Substring(7).Split(","c)
         Return result2(1).Replace("""", "").Replace(vbCr, "")
     End Function
 
     Public Function GetBatteryCharge() As Integer
         Dim result As String = mLineTerm.SendCmd("AT+CBC")
         ' Skips "+CBC: " (6 characters); field 1 is the charge level.
-        Dim result2() As String = result.Split(CChar(Chr(10)))(1).Substring(6).Split(","c)
+        Dim result2() As String = result.Split(Chr(10))(1).Substring(6).Split(","c)
         Return CInt(result2(1))
     End Function
 
     Public Function GetServiceCenterNumber() As String
         Dim result As String = mLineTerm.SendCmd("AT+CSCA?")
         ' Skips "+CSCA: " (7 characters); field 0 is the number as UCS2 hex.
-        Dim result2() As String = result.Split(CChar(Chr(10)))(1).Substring(7).Split(","c)
+        Dim result2() As String = result.Split(Chr(10))(1).Substring(7).Split(","c)
         Return globalDatas.DecodeUnicode(result2(0).Replace("""", ""))
     End Function
 
     Public Function GetManufacturerID() As String
         Dim result As String = mLineTerm.SendCmd("AT+CGMI")
-        Return result.Split(CChar(Chr(10)))(1).Replace(vbCr, "")
+        Return result.Split(Chr(10))(1).Replace(vbCr, "")
     End Function
 
     Public Function GetModelID() As String
         Dim result As String = mLineTerm.SendCmd("AT+CGMM")
-        Return result.Split(CChar(Chr(10)))(1).Replace(vbCr, "")
+        Return result.Split(Chr(10))(1).Replace(vbCr, "")
     End Function
 
     Public Function GetQualityOfService() As Integer
         Dim result As String = mLineTerm.SendCmd("AT+CSQ")
         ' Skips "+CSQ: " (6 characters); field 0 is the signal reading and field 1 the bit error
         ' rate, which is ignored.
-        Dim resultArray() As String = result.Split(CChar(Chr(10)))(1).Substring(6).Split(","c)
+        Dim resultArray() As String = result.Split(Chr(10))(1).Substring(6).Split(","c)
         Dim rawValue As Integer = CInt(resultArray(0))
         ' Maps the raw reading to a negative level; 99 and unmapped values give 0. Example: 15
         ' gives -113 + 15 * 2 = -83.

@@ -87,11 +87,9 @@ Public Class PhonebookForm
         ' numbering.
         largestID = largestID + 1
 
-        Dim pbName As String = String.Empty
-        pbName = InputBox("请输入姓名")
+        Dim pbName As String = InputBox("请输入姓名")
 
-        Dim pbNumber As String = String.Empty
-        pbNumber = InputBox("请输入号码")
+        Dim pbNumber As String = InputBox("请输入号码")
 
         ' InputBox returns an empty string on Cancel, so cancelling either prompt rejects the
         ' entry.

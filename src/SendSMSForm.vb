@@ -74,10 +74,7 @@ Public Class SendSMSForm
     End Sub
 
     Private Sub btnSend_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSend.Click
-        Dim bResult As Boolean
-
-        bResult = globalDatas.InitPhone()
-        If bResult = False Then Exit Sub
+        If globalDatas.InitPhone() = False Then Exit Sub
 
         ' This is copied on every send, so a changed service centre applies immediately.
         Startup.pc.ServiceCenterNumber = Startup.globalData.ServiceCenter

@@ -67,11 +67,7 @@ Public Module globalDatas
     End Function
 
     Public Function GetApplicationStartupDirectory() As String
-        Dim exePath As String = _
-            System.Reflection.Assembly.GetExecutingAssembly().Location
-        Dim exeStartupDirectory As String = _
-            System.IO.Path.GetDirectoryName(exePath)
-        Return exeStartupDirectory
+        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
     End Function
 
     Public Sub WriteHistory(ByVal status As PhoneController.AT_SMSStatus, _

@@ -66,14 +66,6 @@ Namespace OpenNETCF.IO.Serial
             End Set
         End Property
 
-        Public ReadOnly Property InBufferCount() As Integer
-            Get
-                SyncLock mReceived
-                    Return CInt(mReceived.Length)
-                End SyncLock
-            End Get
-        End Property
-
         Public ReadOnly Property Input() As Byte()
             Get
                 SyncLock mReceived
